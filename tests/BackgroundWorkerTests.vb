@@ -23,14 +23,20 @@ Public Class BackgroundWorkerTests
         Dim objWorker As New BackgroundWorker
         Dim intWorkThread As Integer
         Dim objProgress As ProgressChangedEventArgs = Nothing
+        Dim objProgressed As New ManualResetEvent(False)
 
         AddHandler objWorker.DoWork, Sub(sender, e)
                                          intWorkThread = Thread.CurrentThread.ManagedThreadId
                                          objWorker.ReportProgress(50, "half")
                                          e.Result = CStr(e.Argument) & " done"
                                      End Sub
-        AddHandler objWorker.ProgressChanged, Sub(sender, e) objProgress = e
+        AddHandler objWorker.ProgressChanged, Sub(sender, e)
+                                                  objProgress = e
+                                                  objProgressed.Set()
+                                              End Sub
         Run(objWorker, "job")
+        ' Without a UI thread the report and the completion may run in either order.
+        Assert.True(objProgressed.WaitOne(10000))
 
         Assert.NotEqual(Thread.CurrentThread.ManagedThreadId, intWorkThread)
         Assert.Equal(50, objProgress.ProgressPercentage)
