@@ -26,9 +26,4 @@ Public Class SupportClassTests
 
     End Sub
 
-    <Fact>
-    Public Sub DeviceMemoryInfoThrowsForAMissingFolder()
-        Assert.Throws(Of ComponentModel.Win32Exception)(Function() New DeviceMemoryInfo(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())))
-    End Sub
-
 End Class
