@@ -39,9 +39,9 @@ Public Class DeviceMemoryInfo
                                                ByRef totalBytes As Long, ByRef totalFreeBytes As Long) As Boolean
     End Function
 
-    Private mintFreeBytesAvailable As Long = CLng(0)
-    Private mintTotalBytes As Long = CLng(0)
-    Private mintTotalFreeBytes As Long = CLng(0)
+    Private mintFreeBytesAvailable As Long = 0
+    Private mintTotalBytes As Long = 0
+    Private mintTotalFreeBytes As Long = 0
 
 
     ''' <summary>
