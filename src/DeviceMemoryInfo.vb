@@ -18,7 +18,7 @@ Public Class DeviceMemoryInfo
     '   Declare the Windows API functions
     '   ******************************************************************
 
-    <StructLayout(LayoutKind.[Sequential])>
+    <StructLayout(LayoutKind.Sequential)>
     Private Structure DiskFreeSpace
         ''' <summary>
         ''' Each field is passed ByRef on its own, so this order does not affect the call.
