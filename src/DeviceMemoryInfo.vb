@@ -69,7 +69,7 @@ Public Class DeviceMemoryInfo
     ''' Throws Win32Exception if the query fails, so no instance is made with unread figures.
     ''' </summary>
     Public Sub New(Optional vstrPath As String = Nothing)
-        GetStoreageSize(vstrPath)
+        GetStorageSize(vstrPath)
     End Sub
 
 
@@ -101,7 +101,7 @@ Public Class DeviceMemoryInfo
 
     End Function
 
-    Private Sub GetStoreageSize(vstrPath As String)
+    Private Sub GetStorageSize(vstrPath As String)
 
         Dim objDiskFreeSpace As New DiskFreeSpace
 
